@@ -241,7 +241,7 @@ Public Class App
             ' A new instance is used so no values from the partly loaded file carry over.
             Configuration = New AppConfig()
             Configuration.Initialize()
-            RenleTro.Logger.AppLogger.LogMsgUncond(RenleTro.Logger.LogLevel.Warning, "Invalid settings file found. Renamed to '{0}' and reinitialized.", ex)
+            RenleTro.Logger.AppLogger.LogMsgUncond(RenleTro.Logger.LogLevel.Warning, "Invalid settings file found. Renamed to '{0}' and reinitialized.", newFileName)
         End Try
     End Sub
 

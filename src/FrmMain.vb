@@ -116,7 +116,7 @@ Public Class FrmMain
 
         ' Created before RestoreWindowState so the MinimizeToSysTray setter there passes the saved
         ' value on to it.
-        mMinToSysTrayMgr = New MinToSysTrayMgr(Me, True)
+        mMinToSysTrayMgr = New MinToSysTrayMgr(Me, False)
 
         RestoreWindowState()
         chkMinimizeToSysTray.Checked = mMinToSysTrayMgr IsNot Nothing AndAlso mMinToSysTrayMgr.Enabled
