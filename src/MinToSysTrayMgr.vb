@@ -20,7 +20,8 @@ Public Class MinToSysTrayMgr
     Private Sub Form_Resize(sender As Object, e As EventArgs)
         If mForm.WindowState <> FormWindowState.Minimized Then
             mRestoreState = mForm.WindowState
-        ElseIf Enabled AndAlso mForm.Visible Then
+            mTrayIcon.Visible = False
+        ElseIf Enabled AndAlso Not mTrayIcon.Visible Then
             mTrayIcon.Icon = mForm.Icon
             mTrayIcon.Text = mForm.Text
             mTrayIcon.Visible = True
@@ -28,8 +29,8 @@ Public Class MinToSysTrayMgr
         End If
     End Sub
 
+    ''' <summary>The tray icon goes once the form has left the minimized state (Form_Resize).</summary>
     Private Sub TrayIcon_DoubleClick(sender As Object, e As EventArgs)
-        mTrayIcon.Visible = False
         mForm.Show()
         mForm.WindowState = mRestoreState
         mForm.Activate()
