@@ -39,11 +39,15 @@ Public Class ScanTests
     <Fact>
     Public Sub NewTag_IsLoggedToCoreAndTyped_OncePerRescanTime()
         Dim frm = StartScanningStation(Sub(c) c.RescanResetTmr = 3)
+        Dim typed As New TextBox()
+        frm.Controls.Add(typed)
+        typed.Focus()
 
         File.WriteAllText(StandInPath("field.txt"), ReaderTag)
         WaitUntil(Function() frm.lblValue.Text = "Value = 12347")
         Pump(1500)
         Assert.Single(Observations())
+        Assert.StartsWith("12347", typed.Text)
         Assert.Contains(ReaderTag & vbTab & "RFIDTagDownload" & vbTab & "RFIDDownload_Direct" & vbTab & "000", Observations()(0))
 
         File.WriteAllText(StandInPath("field.txt"), OtherTag)

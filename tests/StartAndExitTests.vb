@@ -1,4 +1,5 @@
 Imports System.IO
+Imports RenleTro.Logger
 
 Public Class StartAndExitTests
 
@@ -37,6 +38,25 @@ Public Class StartAndExitTests
         Assert.Equal(invalid, File.ReadAllText(invalidFile))
         Assert.Equal(30, App.Configuration.RescanResetTmr)
         File.Delete(invalidFile)
+    End Sub
+
+    <Fact>
+    Public Sub Start_ChoosesTheFileLoggerByVerboseLogging()
+        NewStandInDir()
+        Dim marker = Guid.NewGuid().ToString()
+        For Each verbose In {False, True}
+            SaveSettings(Sub(c) c.VerboseLoggingEnabled = verbose)
+            Dim frm = StartStation()
+            AppLogger.LogMsg(LogLevel.Debug, "debug {0} {1}", marker, verbose)
+            AppLogger.LogMsg(LogLevel.Warning, "warning {0} {1}", marker, verbose)
+            frm.Close()
+        Next
+        AppLogger.Remove(New FileLogger(LogLevel.Debug))
+
+        Dim log = File.ReadAllText(FileLogger.LogFile)
+        Assert.Contains("warning " & marker & " False", log)
+        Assert.DoesNotContain("debug " & marker & " False", log)
+        Assert.Contains("debug " & marker & " True", log)
     End Sub
 
 End Class

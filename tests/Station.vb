@@ -60,7 +60,7 @@ Friend Module Station
     Friend Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal timeoutMs As Integer = 15000)
         Dim deadline As DateTime = DateTime.Now.AddMilliseconds(timeoutMs)
         Do Until condition()
-            If DateTime.Now > deadline Then Throw New TimeoutException("Condition not met in time: " & Application.OpenForms.OfType(Of FrmMain).FirstOrDefault()?.lblValue.Text & " " & String.Join("|", Observations()))
+            If DateTime.Now > deadline Then Throw New TimeoutException("Condition not met in time.")
             Pump(20)
         Loop
     End Sub
@@ -114,3 +114,10 @@ Friend Class MessageBoxes
         mTimer.Dispose()
     End Sub
 End Class
+
+Friend Module Internals
+    ''' <summary>A private field of the form, read as the program holds it.</summary>
+    Friend Function FieldOf(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Return CType(owner.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static).GetValue(owner), T)
+    End Function
+End Module
