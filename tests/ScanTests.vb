@@ -82,7 +82,7 @@ Public Class ScanTests
     Public Sub EmptyField_TimesOut_AndScanningResumes()
         Dim frm = StartScanningStation()
         Dim timedOut As Boolean = False
-        Dim reader = CType(GetType(FrmMain).GetField("RFIDReader", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), RenleTro.RFID.ThingMagic.MXeControl)
+        Dim reader = FieldOf(Of RenleTro.RFID.ThingMagic.MXeControl)(frm, "RFIDReader")
         AddHandler reader.RFIDProcessTimeout, Sub() timedOut = True
         WaitUntil(Function() timedOut, 8000)
         Pump(500)

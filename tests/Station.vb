@@ -85,6 +85,11 @@ Friend Module Station
         timer.Start()
     End Sub
 
+    ''' <summary>A private field of the program's object, read as the program holds it.</summary>
+    Friend Function FieldOf(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Return CType(owner.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static).GetValue(owner), T)
+    End Function
+
     Friend Sub EnterAccessCode(ByVal code As String)
         WhenShown(Of FrmEnterPassword)(Sub(f)
                                            f.txtPassword.Text = code
@@ -114,10 +119,3 @@ Friend Class MessageBoxes
         mTimer.Dispose()
     End Sub
 End Class
-
-Friend Module Internals
-    ''' <summary>A private field of the form, read as the program holds it.</summary>
-    Friend Function FieldOf(Of T)(ByVal owner As Object, ByVal name As String) As T
-        Return CType(owner.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static).GetValue(owner), T)
-    End Function
-End Module
