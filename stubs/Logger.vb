@@ -32,9 +32,10 @@ Namespace RenleTro.Logger
         End Property
 
         Public Sub Write(ByVal level As LogLevel, ByVal text As String)
+            Dim logPath As String = LogFile
             SyncLock FileLock
-                Directory.CreateDirectory(Path.GetDirectoryName(LogFile))
-                File.AppendAllText(LogFile, String.Format("{0:yyyy-MM-dd HH:mm:ss.fff} {1,-7} {2}{3}", DateTime.Now, level, text, Environment.NewLine))
+                Directory.CreateDirectory(Path.GetDirectoryName(logPath))
+                File.AppendAllText(logPath, String.Format("{0:yyyy-MM-dd HH:mm:ss.fff} {1,-7} {2}{3}", DateTime.Now, level, text, Environment.NewLine))
             End SyncLock
         End Sub
 
