@@ -49,11 +49,16 @@ Namespace RenleTro.Logger
         End Function
     End Class
 
+    ''' <summary>
+    ''' Holds the one file logger for Log.txt: a logger that is added takes the place of the one held.
+    ''' Until the program adds its own, it holds one at Warning level.
+    ''' </summary>
     Public NotInheritable Class AppLogger
-        Private Shared ReadOnly Loggers As New List(Of FileLogger)
+        Private Shared ReadOnly Loggers As New List(Of FileLogger) From {New FileLogger(LogLevel.Warning)}
 
         Public Shared Sub Add(ByVal logger As FileLogger)
             SyncLock Loggers
+                Loggers.Clear()
                 Loggers.Add(logger)
             End SyncLock
         End Sub

@@ -81,19 +81,27 @@ Public Class OptionsTests
 
     <Fact>
     Public Sub VerboseLoggingToggle_SwapsTheFileLoggerAtOnce()
-        SaveSettings()
-        Using o As New FrmOptions(False, Nothing)
-            o.Show()
-            o.cbEnableVerboseLogging.Checked = True
-            AppLogger.LogMsg(LogLevel.Verbose, "verbose line one")
-            o.cbEnableVerboseLogging.Checked = False
-            AppLogger.LogMsg(LogLevel.Verbose, "verbose line two")
-            AppLogger.LogMsg(LogLevel.Info, "info line")
-        End Using
+        NewStandInDir()
+        SaveSettings(Sub(c)
+                         c.VerboseLoggingEnabled = True
+                         c.InstalledResourceCode = Security.EncryptStringSHA256("1234")
+                     End Sub)
+        Dim frm = StartStation()
+        Dim marker = Guid.NewGuid().ToString()
+        EnterAccessCode("1234")
+        WhenShown(Of FrmOptions)(Sub(o)
+                                     o.cbEnableVerboseLogging.Checked = False
+                                     AppLogger.LogMsg(LogLevel.Debug, "off {0}", marker)
+                                     o.cbEnableVerboseLogging.Checked = True
+                                     AppLogger.LogMsg(LogLevel.Debug, "on {0}", marker)
+                                     o.btnCancel.PerformClick()
+                                 End Sub)
+        frm.mnuOptions.PerformClick()
+        frm.Close()
+
         Dim log = File.ReadAllText(FileLogger.LogFile)
-        Assert.Contains("verbose line one", log)
-        Assert.DoesNotContain("verbose line two", log)
-        Assert.Contains("info line", log)
+        Assert.DoesNotContain("off " & marker, log)
+        Assert.Single(log.Split({vbLf}, StringSplitOptions.None).Where(Function(line) line.Contains("on " & marker)))
     End Sub
 
     <Fact>

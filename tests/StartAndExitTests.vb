@@ -33,9 +33,11 @@ Public Class StartAndExitTests
         Dim invalid = File.ReadAllText(SettingsFile).Replace("value=""99""", "value=""ninety""")
         File.WriteAllText(SettingsFile, invalid)
 
+        GetType(AppLogger).TypeInitializer.Invoke(Nothing, Nothing)   ' as at a new start: no logger added yet
         LoadSettings()
 
         Assert.Equal(invalid, File.ReadAllText(invalidFile))
+        Assert.Contains("Renamed to '" & invalidFile & "'", File.ReadAllText(FileLogger.LogFile))
         Assert.Equal(30, App.Configuration.RescanResetTmr)
         File.Delete(invalidFile)
     End Sub
@@ -51,7 +53,6 @@ Public Class StartAndExitTests
             AppLogger.LogMsg(LogLevel.Warning, "warning {0} {1}", marker, verbose)
             frm.Close()
         Next
-        AppLogger.Remove(New FileLogger(LogLevel.Debug))
 
         Dim log = File.ReadAllText(FileLogger.LogFile)
         Assert.Contains("warning " & marker & " False", log)
