@@ -54,37 +54,35 @@ Namespace RenleTro.Logger
     ''' Until the program adds its own, it holds one at Warning level.
     ''' </summary>
     Public NotInheritable Class AppLogger
-        Private Shared ReadOnly Loggers As New List(Of FileLogger) From {New FileLogger(LogLevel.Warning)}
+        Private Shared ReadOnly LoggerLock As New Object()
+        Private Shared mFileLogger As New FileLogger(LogLevel.Warning)
 
         Public Shared Sub Add(ByVal logger As FileLogger)
-            SyncLock Loggers
-                Loggers.Clear()
-                Loggers.Add(logger)
+            SyncLock LoggerLock
+                mFileLogger = logger
             End SyncLock
         End Sub
 
         Public Shared Sub Remove(ByVal logger As FileLogger)
-            SyncLock Loggers
-                Loggers.Remove(logger)
+            SyncLock LoggerLock
+                If logger.Equals(mFileLogger) Then mFileLogger = Nothing
             End SyncLock
         End Sub
 
-        ''' <summary>Writes through each logger whose level admits the message's level.</summary>
+        ''' <summary>Writes through the file logger when its level admits the message's level.</summary>
         Public Shared Sub LogMsg(ByVal level As LogLevel, ByVal format As String, ParamArray args() As Object)
             WriteThrough(level, format, args, False)
         End Sub
 
-        ''' <summary>Writes through every logger, whatever its level.</summary>
+        ''' <summary>Writes through the file logger, whatever its level.</summary>
         Public Shared Sub LogMsgUncond(ByVal level As LogLevel, ByVal format As String, ParamArray args() As Object)
             WriteThrough(level, format, args, True)
         End Sub
 
         Private Shared Sub WriteThrough(ByVal level As LogLevel, ByVal format As String, ByVal args() As Object, ByVal unconditional As Boolean)
             Dim text As String = String.Format(format, args)
-            SyncLock Loggers
-                For Each target In Loggers
-                    If unconditional OrElse level >= target.Level Then target.Write(level, text)
-                Next
+            SyncLock LoggerLock
+                If mFileLogger IsNot Nothing AndAlso (unconditional OrElse level >= mFileLogger.Level) Then mFileLogger.Write(level, text)
             End SyncLock
         End Sub
     End Class
