@@ -147,7 +147,7 @@ Public Class AppConfig
             HostServerIPAdrs = DEF_GATE_SERVER_IP_ADDRESS
 
             HostServerPort = DEF_GATE_SERVER_IP_PORT
-            TransferScanTimeout_sec = DEF_SCAN_TIMEOUT_MS
+            TransferScanTimeout_sec = DEF_SCAN_TIMEOUT_MS \ 1000
             Impinj_Reader_Address = DEF_IMPINJ_ADRS
             RFID_ReaderMode = DEF_IMPINJ_READ_MODE
             RFID_SearchMode = DEF_IMPINJ_SEARCH_MODE
@@ -232,8 +232,10 @@ Public Class App
             ' Provider was created by OnCreateDefaultProvider during the failed Initialize, so it
             ' is the file provider.
             Dim fileName As String = DirectCast(Configuration.Provider, Westwind.Utilities.Configuration.ConfigurationFileConfigurationProvider(Of AppConfig)).ConfigurationFile
-            ' The new name holds only the day, in the yyyy_MM_dd format, not the time.
+            ' The new name holds the day, in the yyyy_MM_dd format. If a file of that day is already
+            ' there, the time is added, so the earlier file is kept.
             Dim newFileName = IO.Path.Combine(System.IO.Path.GetDirectoryName(fileName), String.Format("{0}{1}.xml", "Settings_Invalid_", Now.ToString("yyyy_MM_dd")))
+            If IO.File.Exists(newFileName) Then newFileName = IO.Path.Combine(System.IO.Path.GetDirectoryName(fileName), String.Format("{0}{1}.xml", "Settings_Invalid_", Now.ToString("yyyy_MM_dd_HH_mm_ss_fff")))
             ' With the old file moved away, the next Initialize finds no file and starts from
             ' defaults.
             IO.File.Move(fileName, newFileName)

@@ -27,19 +27,27 @@ Public Class StartAndExitTests
 
     <Fact>
     Public Sub Start_WithASettingsFileThatFailsToLoad_MovesItAsideAndUsesDefaults()
-        SaveSettings(Sub(c) c.RescanResetTmr = 99)
         Dim invalidFile = Path.Combine(App.CommonAppDataPath, "Settings_Invalid_" & DateTime.Now.ToString("yyyy_MM_dd") & ".xml")
-        File.Delete(invalidFile)
-        Dim invalid = File.ReadAllText(SettingsFile).Replace("value=""99""", "value=""ninety""")
-        File.WriteAllText(SettingsFile, invalid)
+        Dim invalidFiles = Function() Directory.GetFiles(App.CommonAppDataPath, "Settings_Invalid_*.xml")
+        For Each f In invalidFiles()
+            File.Delete(f)
+        Next
 
-        GetType(AppLogger).TypeInitializer.Invoke(Nothing, Nothing)   ' as at a new start: no logger added yet
-        LoadSettings()
+        ' The second failure on the same day keeps the first day's file.
+        For Each bad In {"ninety", "sixty"}
+            SaveSettings(Sub(c) c.RescanResetTmr = 99)
+            Dim invalid = File.ReadAllText(SettingsFile).Replace("value=""99""", "value=""" & bad & """")
+            File.WriteAllText(SettingsFile, invalid)
 
-        Assert.Equal(invalid, File.ReadAllText(invalidFile))
-        Assert.Contains("Renamed to '" & invalidFile & "'", File.ReadAllText(FileLogger.LogFile))
-        Assert.Equal(30, App.Configuration.RescanResetTmr)
-        File.Delete(invalidFile)
+            GetType(AppLogger).TypeInitializer.Invoke(Nothing, Nothing)   ' as at a new start: no logger added yet
+            LoadSettings()
+
+            Dim moved = invalidFiles().Single(Function(f) File.ReadAllText(f) = invalid)
+            Assert.Contains("Renamed to '" & moved & "'", File.ReadAllText(FileLogger.LogFile))
+            Assert.Contains("value=""ninety""", File.ReadAllText(invalidFile))
+            Assert.Equal(30, App.Configuration.RescanResetTmr)
+            Assert.Equal(60, App.Configuration.TransferScanTimeout_sec)
+        Next
     End Sub
 
     <Fact>
