@@ -493,6 +493,10 @@ Public Class FrmMain
 
                         'Get tag from Mgr
                         Dim tagInfo As Tag128 = Tag128.TryConvertTagHexToTag128(rfidTag.FullEPCHexString)
+                        If tagInfo Is Nothing Then
+                            AppLogger.LogMsg(LogLevel.Warning, "FrmMain - RFID tag {0} does not convert", rfidTag.FullEPCHexString)
+                            Continue For
+                        End If
 
                         ' An exception from the conversion here ends the loop. The catch below
                         ' logs it, and the remaining tags in this batch are not processed.
