@@ -235,7 +235,7 @@ Public Class App
             ' The new name holds the day, in the yyyy_MM_dd format. If a file of that day is already
             ' there, the time is added, so the earlier file is kept.
             Dim newFileName = IO.Path.Combine(System.IO.Path.GetDirectoryName(fileName), String.Format("{0}{1}.xml", "Settings_Invalid_", Now.ToString("yyyy_MM_dd")))
-            If IO.File.Exists(newFileName) Then newFileName = IO.Path.Combine(System.IO.Path.GetDirectoryName(fileName), String.Format("{0}{1}.xml", "Settings_Invalid_", Now.ToString("yyyy_MM_dd_HH_mm_ss_fff")))
+            If IO.File.Exists(newFileName) Then newFileName = IO.Path.ChangeExtension(newFileName, Nothing) & Now.ToString("_HH_mm_ss_fff") & ".xml"
             ' With the old file moved away, the next Initialize finds no file and starts from
             ' defaults.
             IO.File.Move(fileName, newFileName)
