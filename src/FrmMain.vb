@@ -503,12 +503,12 @@ Public Class FrmMain
                         Dim seqId As Long = CLng(tagInfo.SeqId)
 
                         'Have. Collect Observation
-                        Dim Obs As New Observation(Now(), CType(tagInfo, EPCglobal.TDS.EPCEncoding).GetHexStringFull(), "RFIDTagDownload", 1, Observation.ObservationType.RFIDDownload_Direct, App.Configuration.Ant1UserId, 0, "")
+                        Dim Obs As New Observation(Now(), tagInfo.GetHexStringFull(), "RFIDTagDownload", 1, Observation.ObservationType.RFIDDownload_Direct, App.Configuration.Ant1UserId, 0, "")
 
                         ' Keystrokes and the display update happen only after Core accepts the
                         ' observation.
                         If S_CoreClient.LogObservation(Obs) = True Then
-                            Dim instructionText As String = If(tagInfo IsNot Nothing, (tagInfo.SeqId & tagInfo.TagType).ToString(), "")
+                            Dim instructionText As String = If(tagInfo IsNot Nothing, tagInfo.SeqId & tagInfo.TagType, "")
 
                             If IsMnuOptionsEntry = False Then
                                 ' SendKeys types into whichever window has focus. For example,

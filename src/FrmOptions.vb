@@ -93,7 +93,7 @@ Public Class FrmOptions
             ' Only equality is checked, so any matching pair, including two empty entries, is
             ' accepted.
             If txtNewPassword1.Text = txtNewPassword2.Text Then
-                App.Configuration.InstalledResourceCode = RenleTro.Utility.Security.EncryptStringSHA256(txtNewPassword1.Text).ToString()
+                App.Configuration.InstalledResourceCode = RenleTro.Utility.Security.EncryptStringSHA256(txtNewPassword1.Text)
                 App.Configuration.Write()
                 txtCurrentPassword.Text = Nothing
                 txtNewPassword1.Text = Nothing
