@@ -68,7 +68,7 @@ Public Class FrmOptions
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
 
         If IsValid() Then
-            Utilities()
+            SaveOptions()
             ' Setting DialogResult closes the modal form, and this only happens after validation
             ' and saving.
             DialogResult = DialogResult.OK
@@ -80,7 +80,7 @@ Public Class FrmOptions
         DialogResult = DialogResult.Cancel
     End Sub
 
-    Private Sub btnOtpion_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnGeneral.Click, btnRFIDReader.Click, btnSecurity.Click
+    Private Sub btnOption_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnGeneral.Click, btnRFIDReader.Click, btnSecurity.Click
 
         Dim btn As Button = TryCast(sender, Button)
         SetOptionMenuButtonBackground(btn)
@@ -191,7 +191,7 @@ Public Class FrmOptions
         Return True
     End Function
 
-    Private Sub Utilities()
+    Private Sub SaveOptions()
         App.Configuration.CoreEndPointName = txtCoreEndpointName.Text
         ' CInt and CDbl below rely on IsValid having passed for these controls first.
         App.Configuration.RescanResetTmr = CInt(txtRescanResetTmr.Text)
